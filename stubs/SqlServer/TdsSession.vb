@@ -41,17 +41,16 @@ Public Class TdsSession
         SyncLock m_Db
             Try
                 Using cmd As New SqliteCommand(szSQL, m_Db), reader = cmd.ExecuteReader()
-                    Dim bResults = False
+                    Dim nRows As Long = -1
                     Do
                         If reader.FieldCount > 0 Then
-                            If bResults Then WriteDone(w, &H11, 0) ' the previous result set, with more to come
-                            bResults = True
-                            WriteResultSet(reader, w)
+                            If nRows >= 0 Then WriteDone(w, &H11, nRows) ' the previous result set, with more to come
+                            nRows = WriteResultSet(reader, w)
                         End If
                     Loop While reader.NextResult()
                     Dim szVerb = szSQL.TrimStart().Split(New Char() {}, 2)(0).ToUpperInvariant
-                    If bResults Then
-                        ' WriteResultSet left its DONE to here
+                    If nRows >= 0 Then
+                        WriteDone(w, &H10, nRows)
                     ElseIf {"INSERT", "UPDATE", "DELETE", "REPLACE"}.Contains(szVerb) Then
                         WriteDone(w, &H10, reader.RecordsAffected)
                     Else
@@ -67,9 +66,9 @@ Public Class TdsSession
 
     ''' <summary>
     ''' A column whose values are all integers goes as a bigint (INTN), all numbers as a float
-    ''' (FLTN), anything else as nvarchar text. The closing DONE carries the row count.
+    ''' (FLTN), anything else as nvarchar text. Returns the row count for the DONE that follows.
     ''' </summary>
-    Private Sub WriteResultSet(ByVal reader As SqliteDataReader, ByVal w As BinaryWriter)
+    Private Function WriteResultSet(ByVal reader As SqliteDataReader, ByVal w As BinaryWriter) As Long
         Dim rows As New List(Of Object())
         Do While reader.Read()
             Dim values(reader.FieldCount - 1) As Object
@@ -113,8 +112,8 @@ Public Class TdsSession
                 End If
             Next
         Next
-        WriteDone(w, &H10, rows.Count)
-    End Sub
+        Return rows.Count
+    End Function
 
     Private Shared Sub WriteLoginAck(ByVal w As BinaryWriter)
         Const szName = "SQLite"
