@@ -18,11 +18,8 @@ Public Class Range
     Public ReadOnly Property Font As New Font
     Public ReadOnly Property Borders As New Borders
 
-    ''' <summary>The first cell's value; setting it fills every cell of the range.</summary>
-    Public Property Value As Object
-        Get
-            Return m_Sheet.GetValue(m_nRow1, m_nCol1)
-        End Get
+    ''' <summary>Setting it fills every cell of the range.</summary>
+    Public WriteOnly Property Value As Object
         Set(ByVal value As Object)
             For r = m_nRow1 To m_nRow2
                 For c = m_nCol1 To m_nCol2
@@ -33,10 +30,7 @@ Public Class Range
     End Property
 
     ''' <summary>Number formats are held for whole columns, the columns this range spans.</summary>
-    Public Property NumberFormat As Object
-        Get
-            Return If(m_Sheet.ColumnFormats.ContainsKey(m_nCol1), m_Sheet.ColumnFormats(m_nCol1), "General")
-        End Get
+    Public WriteOnly Property NumberFormat As Object
         Set(ByVal value As Object)
             For c = m_nCol1 To m_nCol2
                 m_Sheet.ColumnFormats(c) = value

@@ -11,10 +11,7 @@ Public Class Worksheet
         Name = szName
     End Sub
 
-    Public Property Cells(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As Object
-        Get
-            Return New Range(Me, RowIndex, ColumnIndex, RowIndex, ColumnIndex)
-        End Get
+    Public WriteOnly Property Cells(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As Object
         Set(ByVal value As Object)
             SetValue(RowIndex, ColumnIndex, value)
         End Set
