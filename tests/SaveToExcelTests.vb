@@ -34,7 +34,7 @@ Public Class SaveToExcelTests
     Public Sub TitledExportPutsTotalsUnderVisibleColumns()
         Dim user = New UserInput().Run(Sub() Call New SaveToExcel().Export("Title", {"Sub1", "Sub2"}, NewGrid(), True, 2, 2))
         Assert.Equal({"Title" & vbTab, vbTab, "Sub1" & vbTab, "Sub2" & vbTab, "Code" & vbTab & "Amount",
-                      "7" & vbTab & "5", "10" & vbTab & "7", "합계" & vbTab & "=SUM(B6:B7)", ""}, Lines(user))
+                      "7" & vbTab & "5", "10" & vbTab & "7", "합계" & vbTab & "12", ""}, Lines(user))
 
         user = New UserInput().Run(Sub() Call New SaveToExcel().Export("Title", {"Sub1", "Sub2"}, NewGrid(), True, 2, -1))
         Assert.Equal({"Title" & vbTab, vbTab, "Sub1" & vbTab, "Sub2" & vbTab, "Code" & vbTab & "Amount",

@@ -54,7 +54,7 @@ Public Class Workbook
         End Get
     End Property
 
-    Public Sub Close()
+    Public Sub Close(Optional ByVal SaveChanges As Object = Nothing)
     End Sub
 End Class
 

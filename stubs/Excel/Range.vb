@@ -29,12 +29,9 @@ Public Class Range
         End Set
     End Property
 
-    ''' <summary>Number formats are held for whole columns, the columns this range spans.</summary>
     Public WriteOnly Property NumberFormat As Object
         Set(ByVal value As Object)
-            For c = m_nCol1 To m_nCol2
-                m_Sheet.ColumnFormats(c) = value
-            Next
+            m_Sheet.SetFormat(m_nRow1, m_nCol1, m_nRow2, m_nCol2, value)
         End Set
     End Property
 
