@@ -145,8 +145,9 @@ Public Class SaveToExcel
             If bSummary = True And nSummeryStart > 0 And nSummaryEnd > 0 Then
                 xlWorkSheet.Cells(3 + nSubTitleCount + gridData.RowCount + 1, 1) = "합계"
                 ' The totals label is merged across columns 1 to nSummeryStart-1, so it sits to
-                ' the left of the first summed column.
-                xlRange = xlWorkSheet.Range(GetCellName(3 + nSubTitleCount + gridData.RowCount + 1, 1), GetCellName(3 + nSubTitleCount + gridData.RowCount + 1, nSummeryStart - 1))
+                ' the left of the first summed column. When totals start at column 1, the label
+                ' keeps column 1 alone and the first sum takes its place.
+                xlRange = xlWorkSheet.Range(GetCellName(3 + nSubTitleCount + gridData.RowCount + 1, 1), GetCellName(3 + nSubTitleCount + gridData.RowCount + 1, Math.Max(nSummeryStart - 1, 1)))
                 xlRange.Merge(True)
                 xlRange.VerticalAlignment = -4108
                 xlRange.HorizontalAlignment = -4108
@@ -397,7 +398,7 @@ Public Class SaveToExcel
 
             If bSummary = True And nSummeryStart > 0 And nSummaryEnd > 0 Then
                 xlWorkSheet.Cells(3 + nSubTitleCount + gridData.RowCount + 1, 1) = "합계"
-                xlRange = xlWorkSheet.Range(GetCellName(3 + nSubTitleCount + gridData.RowCount + 1, 1), GetCellName(3 + nSubTitleCount + gridData.RowCount + 1, nSummeryStart - 1))
+                xlRange = xlWorkSheet.Range(GetCellName(3 + nSubTitleCount + gridData.RowCount + 1, 1), GetCellName(3 + nSubTitleCount + gridData.RowCount + 1, Math.Max(nSummeryStart - 1, 1)))
                 xlRange.Merge(True)
                 xlRange.VerticalAlignment = -4108
                 xlRange.HorizontalAlignment = -4108
@@ -407,6 +408,9 @@ Public Class SaveToExcel
                 For l = 0 To gridData.ColumnCount - 1
                     If gridData.Columns(l).Visible = True Then
                         If j >= nSummeryStart And j <= nSummaryEnd Then
+                            ' The column is text ("@"), so the totals cell goes back to General
+                            ' first; Excel would keep the formula as text otherwise.
+                            xlWorkSheet.Range(GetCellName(3 + nSubTitleCount + gridData.RowCount + 1, j), GetCellName(3 + nSubTitleCount + gridData.RowCount + 1, j)).NumberFormat = "General"
                             xlWorkSheet.Cells(3 + nSubTitleCount + gridData.RowCount + 1, j) = String.Format("=SUM({0}:{1})", GetCellName(4 + nSubTitleCount, j), GetCellName(3 + nSubTitleCount + gridData.RowCount, j))
                         End If
                         j = j + 1

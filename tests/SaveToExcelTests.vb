@@ -36,6 +36,10 @@ Public Class SaveToExcelTests
         Assert.Equal({"Title" & vbTab, vbTab, "Sub1" & vbTab, "Sub2" & vbTab, "Code" & vbTab & "Amount",
                       "7" & vbTab & "5", "10" & vbTab & "7", "합계" & vbTab & "12", ""}, Lines(user))
 
+        user = New UserInput().Run(Sub() Call New SaveToExcel().Export("Title", {}, NewGrid(), True, 1, 2))
+        Assert.Equal({"엑셀저장 완료!!!."}, user.Messages)
+        Assert.Equal("17" & vbTab & "12", Lines(user)(5))
+
         user = New UserInput().Run(Sub() Call New SaveToExcel().Export("Title", {"Sub1", "Sub2"}, NewGrid(), True, 2, -1))
         Assert.Equal({"Title" & vbTab, vbTab, "Sub1" & vbTab, "Sub2" & vbTab, "Code" & vbTab & "Amount",
                       "7" & vbTab & "5", "10" & vbTab & "7", ""}, Lines(user))
@@ -43,8 +47,9 @@ Public Class SaveToExcelTests
 
     <Fact>
     Public Sub StringExportsKeepTextAsGiven()
-        Dim user = New UserInput().Run(Sub() Call New SaveToExcel().ExportToString("Title", {"Sub1"}, NewGrid()))
+        Dim user = New UserInput().Run(Sub() Call New SaveToExcel().ExportToString("Title", {"Sub1"}, NewGrid(), True, 2, 2))
         Assert.Equal("007" & vbTab & "5", Lines(user)(4))
+        Assert.Equal("합계" & vbTab & "12", Lines(user)(6))
 
         user = New UserInput().Run(Sub() Call New SaveToExcel().ExportToString(NewGrid()))
         Assert.Equal("007" & vbTab & "5", Lines(user)(1))
