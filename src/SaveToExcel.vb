@@ -69,7 +69,7 @@ Public Class SaveToExcel
             nSubTitleCount = szSubTitle.Length
 
             ' CreateObject starts a separate Excel instance. It stays hidden while the sheet is
-            ' filled cell by cell and is shown only after the completion message.
+            ' filled cell by cell and is shown only after the completion or error message.
             xlApp = CreateObject("Excel.Application")
             xlApp.Visible = False
 
@@ -170,7 +170,7 @@ Public Class SaveToExcel
                     End If
                 Next
 
-                xlRange = xlWorkSheet.Range(GetCellName(3 + nSubTitleCount + gridData.RowCount + 1, 1), GetCellName(3 + nSubTitleCount + gridData.RowCount + 1, j))
+                xlRange = xlWorkSheet.Range(GetCellName(3 + nSubTitleCount + gridData.RowCount + 1, 1), GetCellName(3 + nSubTitleCount + gridData.RowCount + 1, nColCount))
                 xlRange.VerticalAlignment = -4108
                 xlRange.HorizontalAlignment = -4108
                 xlRange.Font.Bold = True
@@ -212,6 +212,7 @@ Public Class SaveToExcel
             xlApp = Nothing
         Catch ex As Exception
             MsgBox(ex.ToString)
+            If xlApp IsNot Nothing Then xlApp.Visible = True
         End Try
     End Sub
 
@@ -417,7 +418,7 @@ Public Class SaveToExcel
                     End If
                 Next
 
-                xlRange = xlWorkSheet.Range(GetCellName(3 + nSubTitleCount + gridData.RowCount + 1, 1), GetCellName(3 + nSubTitleCount + gridData.RowCount + 1, j))
+                xlRange = xlWorkSheet.Range(GetCellName(3 + nSubTitleCount + gridData.RowCount + 1, 1), GetCellName(3 + nSubTitleCount + gridData.RowCount + 1, nColCount))
                 xlRange.VerticalAlignment = -4108
                 xlRange.HorizontalAlignment = -4108
                 xlRange.Font.Bold = True
@@ -452,6 +453,7 @@ Public Class SaveToExcel
             xlApp = Nothing
         Catch ex As Exception
             MsgBox(ex.ToString)
+            If xlApp IsNot Nothing Then xlApp.Visible = True
         End Try
     End Sub
 
@@ -629,17 +631,20 @@ Public Class SaveToExcel
             xlRange.ApplyOutlineStyles()
 
 
-            ' Saving before Close means the workbook has no unsaved changes when it is closed.
-            xlSheet.SaveAs(fileSave.FileName)
+            ' Saving before Close means the workbook has no unsaved changes when it is closed. If
+            ' the save fails, the workbook is closed without saving and Excel still quits.
+            Try
+                xlSheet.SaveAs(fileSave.FileName)
+            Finally
+                xlWb.Close(False)
+                xlApp.Quit()
 
-            xlWb.Close()
-            xlApp.Quit()
-
-            ' Releasing the wrappers after Quit keeps .NET references from holding the Excel
-            ' process open.
-            releaseObject(xlApp)
-            releaseObject(xlWb)
-            releaseObject(xlSheet)
+                ' Releasing the wrappers after Quit keeps .NET references from holding the Excel
+                ' process open.
+                releaseObject(xlApp)
+                releaseObject(xlWb)
+                releaseObject(xlSheet)
+            End Try
 
             MsgBox("파일을 저장하였습니다 : " & fileSave.FileName)
         Else
