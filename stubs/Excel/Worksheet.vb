@@ -47,17 +47,11 @@ Public Class Worksheet
         Return value
     End Function
 
-    ''' <summary>
-    ''' A format set on whole columns replaces the formats their cells had; a cell's own format
-    ''' comes before its column's.
-    ''' </summary>
+    ''' <summary>A format is held for whole columns or for single cells; a cell's own format comes first.</summary>
     Friend Sub SetFormat(ByVal nRow1 As Integer, ByVal nCol1 As Integer, ByVal nRow2 As Integer, ByVal nCol2 As Integer, ByVal value As Object)
         For c = nCol1 To nCol2
             If nRow1 = 1 AndAlso nRow2 = MaxRow Then
                 m_ColumnFormats(c) = value
-                For Each key In m_CellFormats.Keys.Where(Function(k) (k And &HFFFF) = c).ToList
-                    m_CellFormats.Remove(key)
-                Next
             Else
                 For r = nRow1 To nRow2
                     m_CellFormats(CLng(r) << 16 Or c) = value
