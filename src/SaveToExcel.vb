@@ -33,11 +33,8 @@ Public Class SaveToExcel
     End Sub
 
     Public Function GetCellName(ByVal nRow As Integer, ByVal nCol As Integer) As String
-        Dim ret As String = ""
-
         ' GetCellName(5, 28) returns "AB5". nCol must lie in 1 to 702.
-        ret = szColHeader(nCol) & Trim(nRow.ToString)
-        Return ret
+        Return szColHeader(nCol) & nRow.ToString
     End Function
 
     ''' <summary>
