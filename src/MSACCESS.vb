@@ -276,7 +276,6 @@ Public Class MSACCESS
     ''' <remarks></remarks>
     Public Function GetConnection() As OleDbConnection
         ' Each call returns a new, unopened connection that the caller must open and dispose.
-        Dim m_Connection As New OleDbConnection(m_szConnection)
-        Return m_Connection
+        Return New OleDbConnection(m_szConnection)
     End Function
 End Class

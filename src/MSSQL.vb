@@ -314,7 +314,6 @@ Public Class MSSQL
     ''' <remarks></remarks>
     Public Function GetConnection() As SqlConnection
         ' Each call returns a new, unopened connection that the caller must open and dispose.
-        Dim m_Connection As New SqlConnection(m_szConnection)
-        Return m_Connection
+        Return New SqlConnection(m_szConnection)
     End Function
 End Class
